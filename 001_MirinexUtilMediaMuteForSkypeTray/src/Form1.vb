@@ -104,15 +104,15 @@ Public Class Form1
                     For Each i In PluginManager.GetPlugins
                         i.StartPlayer()
                     Next
-                    Me.pStatus = IMuter.PlayerStatusEnum.Active
+                    Me.pStatus = IMuter.PlayerStatusEnum.Playing
                 End If
 
             Case SKYPEAPILib.SkypeCallProgress.clsEarlyMedia, _
                  SKYPEAPILib.SkypeCallProgress.clsInProgress, _
                  SKYPEAPILib.SkypeCallProgress.clsOnHold
-                ' Unknown is accepted besides Active, so a call still mutes while the player state
-                ' is not yet known.
-                If Me.pStatus = IMuter.PlayerStatusEnum.Active Or Me.pStatus = IMuter.PlayerStatusEnum.Unknown Then
+                ' Unknown is accepted besides Playing, so a call still mutes while the player state
+                ' is not yet known. Nothing is muted while disabled.
+                If Me.bEnabled And (Me.pStatus = IMuter.PlayerStatusEnum.Playing Or Me.pStatus = IMuter.PlayerStatusEnum.Unknown) Then
                     Dim i As IMuter
                     For Each i In PluginManager.GetPlugins
                         i.MutePlayer()

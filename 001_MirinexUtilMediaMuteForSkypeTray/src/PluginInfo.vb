@@ -21,7 +21,7 @@ Public Class PluginInfo
         lbVersion.Text = plugin.Version.ToString
         lbURL.Text = plugin.URL
         ' Setting LinkArea creates the single link that Links(0) reads next.
-        lbURL.LinkArea = New LinkArea(0, lbURL.Text.Length - 1)
+        lbURL.LinkArea = New LinkArea(0, lbURL.Text.Length)
         ' The click handler reads the URL back from LinkData.
         lbURL.Links(0).LinkData = lbURL.Text ' put url in linkdata
 

@@ -228,7 +228,9 @@ Public Class DataErrorReport
     RaiseEvent CurrentActionChanged(Me, "Preparing data")
     Dim count As Integer = ExceptionDepth() + 2 'Root cause + current exception.
 
+    Dim url As String = GetConfigString("ErrorReport.ErrorReportServer.URL") 'read first: under Mono, the proxy replaces the settings
     Dim es As New ErrorReportServer.WebServerErrorReport
+    If url <> "" Then es.Url = url
     Dim ex As Exception = Exception
     Dim Progress As Integer = 20
 
@@ -241,7 +243,7 @@ Public Class DataErrorReport
 
         res = es.DetailedReportWithNotice(ex.Message, ex.Source, ex.StackTrace, ex.TargetSite.ToString, _
         IP, OS, RuntimeVersion, applicationVersion, _applicationName, _
-        CInt(res), CInt(_addDescription))
+        _addDescription, CInt(res))
 
         ex = ex.InnerException
         Progress = Progress + Int(80 / count)
