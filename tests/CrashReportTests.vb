@@ -57,7 +57,7 @@ Public Class CrashReportTests
         Return result
     End Function
 
-    Private Shared Function Thrown() As Exception
+    Friend Shared Function Thrown() As Exception
         Try
             Try
                 Throw New InvalidOperationException("inner cause")

@@ -3,31 +3,49 @@ Imports Mirinex.Util.Media.MuteForSkype.Tray
 
 ''' <summary>
 ''' Each test starts the tray program through its own Main, as its start command does, with a
-''' "Winamp v1.x" window for the WinAmp plug-in, and ends it from its Exit menu.
+''' "Winamp v1.x" window for the WinAmp plug-in, and ends it from its Exit menu. One thread runs
+''' the programs one after another, since Mono's WinForms marshals to the first thread with a form.
 ''' </summary>
 Public Class TrayTests
     Implements IDisposable
 
-    Private ReadOnly _program As New Threading.Thread(Sub() AppDomain.CurrentDomain.ExecuteAssembly(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MirinexUtilMediaMuteForSkypeTray.exe")))
+    Private Shared ReadOnly Starts As New Concurrent.BlockingCollection(Of Threading.ManualResetEvent)
+    Private Shared ReadOnly UserInterface As Threading.Thread = RunPrograms()
+    Private ReadOnly _ended As New Threading.ManualResetEvent(False)
     Private ReadOnly _form As Form1
     Private ReadOnly _log As String = Path.GetTempFileName()
     Private ReadOnly _plugins As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "plugins")
     Private ReadOnly _handled As New Threading.AutoResetEvent(False)
     Private _skype As StreamWriter
 
+    Private Shared Function RunPrograms() As Threading.Thread
+        Dim thread As New Threading.Thread(Sub()
+                                               For Each ended As Threading.ManualResetEvent In Starts.GetConsumingEnumerable()
+                                                   AppDomain.CurrentDomain.ExecuteAssembly(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MirinexUtilMediaMuteForSkypeTray.exe"))
+                                                   ended.Set()
+                                               Next
+                                           End Sub)
+        thread.IsBackground = True
+        thread.SetApartmentState(Threading.ApartmentState.STA)
+        thread.Start()
+        Return thread
+    End Function
+
     Public Sub New()
         File.Delete(_log)
         Environment.SetEnvironmentVariable("USER32_LOG", _log)
         Environment.SetEnvironmentVariable("USER32_WINDOW_CLASS", "Winamp v1.x")
-        _program.SetApartmentState(Threading.ApartmentState.STA)
-        _program.Start()
+        Starts.Add(_ended)
         _form = OpenForm(Of Form1)()
         _form.Invoke(New MethodInvoker(AddressOf Application.DoEvents))
     End Sub
 
+    ' Also takes the program's exception handlers away, as its process would when it ends.
     Public Sub Dispose() Implements IDisposable.Dispose
-        If _program.IsAlive Then _form.Invoke(New MethodInvoker(AddressOf _form.miExit.PerformClick))
-        _program.Join()
+        RemoveHandler Application.ThreadException, AddressOf _form.MyThreadExceptionEventHandler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf _form.MyUnhandledExceptionEventHandler
+        If Not _ended.WaitOne(0) Then _form.Invoke(New MethodInvoker(AddressOf _form.miExit.PerformClick))
+        Assert.True(_ended.WaitOne(5000))
     End Sub
 
     Friend Shared Function WaitFor(ByVal probe As Func(Of Boolean)) As Boolean
@@ -38,9 +56,10 @@ Public Class TrayTests
         Return False
     End Function
 
-    Private Shared Function OpenForm(Of T As Form)() As T
-        WaitFor(Function() Application.OpenForms.OfType(Of T).Any())
-        Return Application.OpenForms.OfType(Of T).First()
+    Private Shared Function OpenForm(Of T As Form)(Optional ByVal wanted As Func(Of T, Boolean) = Nothing) As T
+        wanted = If(wanted, Function(form) True)
+        WaitFor(Function() Application.OpenForms.OfType(Of T).Any(wanted))
+        Return Application.OpenForms.OfType(Of T).First(wanted)
     End Function
 
     Private Function Member(ByVal name As String) As Object
@@ -124,7 +143,7 @@ Public Class TrayTests
 
     <Fact> Public Sub ExitRemovesTheIconAndEndsTheProgram()
         _form.Invoke(New MethodInvoker(AddressOf _form.miExit.PerformClick))
-        Assert.True(_program.Join(5000))
+        Assert.True(_ended.WaitOne(5000))
         Assert.False(_form.NotifyIcon1.Visible)
     End Sub
 
@@ -147,13 +166,20 @@ Public Class TrayTests
                                    "SendMessage(1, 0x100, 88, 45)", "SendMessage(1, 0x102, 88, 45)", "SendMessage(1, 0x101, 88, 45)"}, Messages())
     End Sub
 
-    <Fact> Public Sub AnErrorOpensTheMessageThenTheReportDialogThatSendsIt()
+    <Fact> Public Sub AnErrorShowsTheMessageThenTheReportDialogThatSendsIt()
         Using server As New ReportServer
-            _form.BeginInvoke(Sub() PluginManager.ReadPlugins(_plugins & "-moved"))
-            Threading.Thread.Sleep(2000)
-            For Each f As Form In Application.OpenForms
-                Console.WriteLine("FORM " & f.GetType().FullName & " " & f.Text & " " & String.Join("|", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
-            Next
+            _form.BeginInvoke(Sub() Application.OnThreadException(CrashReportTests.Thrown()))
+            Dim message As Form = OpenForm(Of Form)(Function(form) Not TypeOf form Is Form1)
+            Assert.True(message.Modal)
+            message.Invoke(New MethodInvoker(AddressOf message.Close))
+            Dim dialog As ErrorReportForm = OpenForm(Of ErrorReportForm)()
+            Assert.Contains("outer failure", dialog.txtError.Text)
+            dialog.Invoke(New MethodInvoker(AddressOf dialog.btnSend.PerformClick))
+            Assert.Equal("Done.", dialog.lbAction.Text)
+            Assert.Equal(100, dialog.pbProgress.Value)
+            Assert.Contains("ExceptionMessage: inner cause", server.Read())
+            dialog.Invoke(New MethodInvoker(AddressOf dialog.btnClose.PerformClick))
+            Assert.True(WaitFor(Function() Application.OpenForms.Count = 1))
         End Using
     End Sub
 
