@@ -112,7 +112,7 @@ Public Class TrayTests
         Assert.Equal(New String() {"SendMessage(1, 0x111, 40047, 0)", "SendMessage(1, 0x111, 40045, 0)"}, Messages())
     End Sub
 
-    <Fact> Public Sub WhileDisabledACallDoesNotMute()
+    <Fact> Public Sub WhileDisabledACallDoesNotMuteButAMutedPlayerStillPlaysAgain()
         _form.Invoke(New MethodInvoker(AddressOf _form.miEnable.PerformClick))
         Assert.False(_form.miEnable.Checked)
         Assert.Same(Member("DisabledIcon"), _form.NotifyIcon1.Icon)
@@ -122,7 +122,9 @@ Public Class TrayTests
         _form.Invoke(New MethodInvoker(AddressOf _form.miEnable.PerformClick))
         Assert.Same(Member("EnabledIcon"), _form.NotifyIcon1.Icon)
         CallStatus("EARLYMEDIA")
-        Assert.Equal(New String() {"SendMessage(1, 0x111, 40047, 0)"}, Messages())
+        _form.Invoke(New MethodInvoker(AddressOf _form.miEnable.PerformClick))
+        CallStatus("FINISHED")
+        Assert.Equal(New String() {"SendMessage(1, 0x111, 40047, 0)", "SendMessage(1, 0x111, 40045, 0)"}, Messages())
     End Sub
 
     <Fact> Public Sub AboutListsThePluginWhoseInfoOpensOnADoubleClick()
