@@ -5,12 +5,14 @@ Imports Mirinex.Util.Media.MuteForSkype.Tray
 ''' Each test starts the tray program through its own Main, as its start command does, with a
 ''' "Winamp v1.x" window for the WinAmp plug-in, and ends it from its Exit menu. One thread runs
 ''' the programs one after another, since Mono's WinForms marshals to the first thread with a form.
+''' Settings are read once: under Mono, System.Web replaces them once a report is sent.
 ''' </summary>
 Public Class TrayTests
     Implements IDisposable
 
     Private Shared ReadOnly Starts As New Concurrent.BlockingCollection(Of Threading.ManualResetEvent)
     Private Shared ReadOnly UserInterface As Threading.Thread = RunPrograms()
+    Private Shared ReadOnly SkypePort As Integer = CInt(ConfigurationManager.AppSettings("SKYPEAPILib.Port"))
     Private ReadOnly _ended As New Threading.ManualResetEvent(False)
     Private ReadOnly _form As Form1
     Private ReadOnly _log As String = Path.GetTempFileName()
@@ -68,7 +70,7 @@ Public Class TrayTests
 
     ' Plays the Skype client on the configured port and lets the 30-second timer attach to it now.
     Private Sub Attach()
-        Dim client As New TcpListener(IPAddress.Loopback, CInt(ConfigurationManager.AppSettings("SKYPEAPILib.Port")))
+        Dim client As New TcpListener(IPAddress.Loopback, SkypePort)
         client.Start()
         _form.Timer1.Interval = 100
         _skype = New StreamWriter(client.AcceptTcpClient().GetStream())
