@@ -11,7 +11,6 @@ Public Class TrayTests
     Implements IDisposable
 
     Private Shared ReadOnly Starts As New Concurrent.BlockingCollection(Of Threading.ManualResetEvent)
-    Private Shared ReadOnly UserInterface As Threading.Thread = RunPrograms()
     Private Shared ReadOnly SkypePort As Integer = CInt(ConfigurationManager.AppSettings("SKYPEAPILib.Port"))
     Private ReadOnly _ended As New Threading.ManualResetEvent(False)
     Private ReadOnly _form As Form1
@@ -20,7 +19,7 @@ Public Class TrayTests
     Private ReadOnly _handled As New Threading.AutoResetEvent(False)
     Private _skype As StreamWriter
 
-    Private Shared Function RunPrograms() As Threading.Thread
+    Shared Sub New()
         Dim thread As New Threading.Thread(Sub()
                                                For Each ended As Threading.ManualResetEvent In Starts.GetConsumingEnumerable()
                                                    AppDomain.CurrentDomain.ExecuteAssembly(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MirinexUtilMediaMuteForSkypeTray.exe"))
@@ -30,8 +29,7 @@ Public Class TrayTests
         thread.IsBackground = True
         thread.SetApartmentState(Threading.ApartmentState.STA)
         thread.Start()
-        Return thread
-    End Function
+    End Sub
 
     Public Sub New()
         File.Delete(_log)
