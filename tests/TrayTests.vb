@@ -151,9 +151,21 @@ Public Class TrayTests
 
     <Fact> Public Sub ThePluginsFolderGivesOneWinAmpAndAMissingFolderIsAnError()
         Assert.Equal("Mirinex.Util.Skype.Plugin.WinAmp_RemoteControl.WinAmp", PluginManager.GetPlugins().Cast(Of Object).Single().GetType().FullName)
-        Assert.Throws(Of Exception)(Sub() PluginManager.ReadPlugins(_plugins & "-moved"))
-        Assert.Empty(PluginManager.GetPlugins())
-        PluginManager.ReadPlugins(_plugins)
+        Directory.Move(_plugins, _plugins & "-moved")
+        Try
+            ' The shared constructor once more, as at the first use in a run without the folder.
+            Dim reading As IAsyncResult = _form.BeginInvoke(Sub() GetType(PluginManager).TypeInitializer.Invoke(Nothing, Nothing))
+            Dim message As Form = OpenForm(Of Form)(Function(form) Not TypeOf form Is Form1)
+            message.Invoke(New MethodInvoker(AddressOf message.Close))
+            Dim dialog As ErrorReportForm = OpenForm(Of ErrorReportForm)()
+            Assert.Contains("Plugin directory doesn't exist", dialog.txtError.Text)
+            dialog.Invoke(New MethodInvoker(AddressOf dialog.btnClose.PerformClick))
+            _form.EndInvoke(reading)
+            Assert.Empty(PluginManager.GetPlugins())
+        Finally
+            Directory.Move(_plugins & "-moved", _plugins)
+            PluginManager.ReadPlugins(_plugins)
+        End Try
     End Sub
 
     <Fact> Public Sub WinAmpSendsKeysToStudioAndNothingWithoutAPlayer()

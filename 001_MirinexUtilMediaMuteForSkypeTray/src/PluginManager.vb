@@ -7,13 +7,18 @@ Public Class PluginManager
     Private Shared PluginInstances As New ArrayList
 
     ''' <summary>
-    ''' Runs once, before PluginManager is first used; an exception here makes the type unusable
-    ''' for the rest of the run.
+    ''' Runs once, before PluginManager is first used. An error, such as a missing plugins folder,
+    ''' goes to the program's ThreadException handler and not out of here, where it would make the
+    ''' type unusable for the rest of the run; the plug-ins read before it stay.
     ''' </summary>
     Shared Sub New()
         'search for a folder called plugins next to the application
         Dim PluginPath As String = (New DirectoryInfo(Assembly.GetEntryAssembly.Location)).Parent.FullName & "\plugins"
-        ReadPlugins(PluginPath)
+        Try
+            ReadPlugins(PluginPath)
+        Catch ex As System.Exception
+            Application.OnThreadException(ex)
+        End Try
     End Sub
 
     'Return all available plugin objects

@@ -82,7 +82,7 @@ Public Class DataErrorReport
     Dim sb As New StringBuilder(1024)
     sb.Append("Exception: ")
     sb.Append(ControlChars.CrLf)
-    sb.Append(Exception.ToString)
+    sb.Append(Exception)
     sb.Append(ControlChars.CrLf)
     sb.Append(ControlChars.CrLf)
 
@@ -241,7 +241,7 @@ Public Class DataErrorReport
       Try
         RaiseEvent ProgressChanged(Me, Progress)
 
-        res = es.DetailedReportWithNotice(ex.Message, ex.Source, ex.StackTrace, ex.TargetSite.ToString, _
+        res = es.DetailedReportWithNotice(ex.Message, ex.Source, ex.StackTrace, If(ex.TargetSite Is Nothing, "", ex.TargetSite.ToString), _
         IP, OS, RuntimeVersion, applicationVersion, _applicationName, _
         _addDescription, CInt(res))
 
@@ -314,7 +314,7 @@ Public Class DataErrorReport
       End If
       Message = Message + "<br><b>Exception ToString :</b> " & HttpUtility.HtmlEncode(Exception.ToString) & "<br>"
     End If
-    If Exception.InnerException IsNot Nothing Then
+    If Exception IsNot Nothing AndAlso Exception.InnerException IsNot Nothing Then
       Message = Message + "<b>Inner Exception source:</b> " & HttpUtility.HtmlEncode(Exception.InnerException.Source) & "<br>"
       Message = Message + "<b>Inner Exception msg:</b> " & HttpUtility.HtmlEncode(Exception.InnerException.Message) & "<br>"
       Message = Message + "<b>Inner Exception stack:</b> " & HttpUtility.HtmlEncode(Exception.InnerException.StackTrace) & "<br>"
@@ -421,7 +421,7 @@ Public Class DataErrorReport
     AddNameValueCollectionToAddDescription("Server variables", _httpContext.Request.ServerVariables)
     AddNameValueCollectionToAddDescription("App Cache", CType(_httpContext.Cache, IEnumerable))
     AddNameValueCollectionToAddDescription("Applications objects", _httpContext.Application)
-    AddNameValueCollectionToAddDescription("Session objects", CType(_httpContext.Session, IEnumerable))
+    AddNameValueCollectionToAddDescription("Session objects", If(_httpContext.Session Is Nothing, Nothing, From key As String In _httpContext.Session Select New DictionaryEntry(key, _httpContext.Session(key))))
   End Sub
 
   Private Sub AddItemToAddDescription(ByVal item As String, ByVal value As String)
