@@ -128,19 +128,22 @@ Public Class TrayTests
     End Sub
 
     <Fact> Public Sub AboutListsThePluginWhoseInfoOpensOnADoubleClick()
-        _form.BeginInvoke(New MethodInvoker(AddressOf _form.miAbout.PerformClick))
+        Dim showing As IAsyncResult = _form.BeginInvoke(New MethodInvoker(AddressOf _form.miAbout.PerformClick))
         Dim about As About = OpenForm(Of About)()
         Assert.Equal(GetType(Form1).Assembly.GetName().Version.ToString(), about.lbVersion.Text)
         Assert.Equal("Mute for Winamp & Sonique", about.listbPlugins.Items.Cast(Of Object).Single().ToString())
         about.Invoke(Sub() about.listbPlugins.SelectedIndex = 0)
-        about.BeginInvoke(Sub() GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(about.listbPlugins, New Object() {EventArgs.Empty}))
+        Dim opening As IAsyncResult = about.BeginInvoke(Sub() GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(about.listbPlugins, New Object() {EventArgs.Empty}))
         Dim info As PluginInfo = OpenForm(Of PluginInfo)()
         Assert.Equal("Mute for Winamp & Sonique", info.lbName.Text)
         Assert.Equal("(c) 2005 Mirinex. John Doe.", info.lbCopyright.Text)
         Assert.Equal("http://blog.author.example/", info.lbURL.Links(0).LinkData)
         Assert.Equal(info.lbURL.Text.Length, info.lbURL.LinkArea.Length)
+        ' Each dialog's ShowDialog returns before the next closes: Mono loses an Exit made while one runs.
         info.Invoke(New MethodInvoker(AddressOf info.Close))
+        about.EndInvoke(opening)
         about.Invoke(New MethodInvoker(AddressOf about.Close))
+        _form.EndInvoke(showing)
     End Sub
 
     <Fact> Public Sub ExitRemovesTheIconAndEndsTheProgram()
@@ -182,7 +185,7 @@ Public Class TrayTests
 
     <Fact> Public Sub AnErrorShowsTheMessageThenTheReportDialogThatSendsIt()
         Using server As New ReportServer
-            _form.BeginInvoke(Sub() Application.OnThreadException(CrashReportTests.Thrown()))
+            Dim reporting As IAsyncResult = _form.BeginInvoke(Sub() Application.OnThreadException(CrashReportTests.Thrown()))
             Dim message As Form = OpenForm(Of Form)(Function(form) Not TypeOf form Is Form1)
             Assert.True(message.Modal)
             message.Invoke(New MethodInvoker(AddressOf message.Close))
@@ -193,7 +196,7 @@ Public Class TrayTests
             Assert.Equal(100, dialog.pbProgress.Value)
             Assert.Contains("ExceptionMessage: inner cause", server.Read())
             dialog.Invoke(New MethodInvoker(AddressOf dialog.btnClose.PerformClick))
-            Assert.True(WaitFor(Function() Application.OpenForms.Count = 1))
+            _form.EndInvoke(reporting)
         End Using
     End Sub
 
