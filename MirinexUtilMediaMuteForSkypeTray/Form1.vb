@@ -28,7 +28,7 @@ Public Class Form1
 
     Private WithEvents objSkype As SKYPEAPILib.Access
     Private objConversion As New SKYPEAPILib.Conversion
-    Private pStatus As IMuter.PlayerStatusEnum = -1
+    Private pStatus As IMuter.PlayerStatusEnum = IMuter.PlayerStatusEnum.Unknown
     Private bConnected As Boolean = False
     Private bEnabled As Boolean = True
     Dim res As New System.Resources.ResourceManager(GetType(Form1))
@@ -48,7 +48,7 @@ Public Class Form1
         Me.Hide()
         Me.Refresh()
 
-        Me.NotifyIcon1.Visible = 1
+        Me.NotifyIcon1.Visible = True
         ' Starts enabled. It falls back to the disabled icon below if the Skype COM object cannot
         ' be created, which leaves objSkype as Nothing.
         Me.EnableMuteForSkype()
@@ -156,9 +156,7 @@ Public Class Form1
     ''' GetManifestResourceStream returns Nothing when no resource has exactly this name.
     ''' </summary>
     Private Shared Function GetResource(ByVal FileName As String) As System.IO.Stream
-        Dim st As System.IO.Stream
-        st = m_Assembly.GetManifestResourceStream(FileName)
-        Return st
+        Return m_Assembly.GetManifestResourceStream(FileName)
     End Function
 
     ''' <summary>
@@ -238,7 +236,7 @@ Public Class Form1
     ''' </summary>
     Sub MyThreadExceptionEventHandler(ByVal sender As Object, _
                                       ByVal args As Threading.ThreadExceptionEventArgs)
-        Dim e As Exception = CType(args.Exception, Exception)
+        Dim e As Exception = args.Exception
         MsgBox("MyThreadExceptionEventHandler caught : " + e.Message, MsgBoxStyle.Critical)
         Dim error_dlg As New Mirinex.Util.CrashReport.WinForm.ErrorReportForm("MuteForSkype", e)
         error_dlg.ShowDialog(Me)
