@@ -269,10 +269,10 @@ namespace Mirinex.Util.Skype.Plugin.WinAmp_RemoteControl
 			// Convert a character into a virtual-key code
 			short result = VkKeyScan(message);
 		
-			uint i2 = MapVirtualKey(Convert.ToUInt32(result), 0);  
-			SendMessage(hwnd_winamp, WM_KEYDOWN, Convert.ToInt32(result), Convert.ToInt32(i2));
-			SendMessage(hwnd_winamp, WM_CHAR, Convert.ToInt32(result), Convert.ToInt32(i2));
-			SendMessage(hwnd_winamp, WM_KEYUP, Convert.ToInt32(result), Convert.ToInt32(i2));
+			uint scanCode = MapVirtualKey(Convert.ToUInt32(result), 0);  
+			SendMessage(hwnd_winamp, WM_KEYDOWN, result, Convert.ToInt32(scanCode));
+			SendMessage(hwnd_winamp, WM_CHAR, result, Convert.ToInt32(scanCode));
+			SendMessage(hwnd_winamp, WM_KEYUP, result, Convert.ToInt32(scanCode));
 		}
 
 		~Win32() {
