@@ -237,7 +237,7 @@ Public Class DataErrorReport
     Dim res As String = "0"
 
     RaiseEvent CurrentActionChanged(Me, "Sending data")
-    While (Not (ex) Is Nothing)
+    While ex IsNot Nothing
       Try
         RaiseEvent ProgressChanged(Me, Progress)
 
@@ -296,12 +296,7 @@ Public Class DataErrorReport
 
     RaiseEvent ProgressChanged(Me, 0)
     RaiseEvent CurrentActionChanged(Me, "Preparing data")
-    Dim count As Integer = ExceptionDepth() + 2 'Root cause + current exception.
-
-    Dim ex As Exception = Exception
     Dim Progress As Integer = 20
-
-    Dim res As String = "0"
 
     'create the text to send
     Dim Message As String = ""
@@ -338,18 +333,12 @@ Public Class DataErrorReport
     RaiseEvent CurrentActionChanged(Me, "Sending data")
     Try
       RaiseEvent ProgressChanged(Me, Progress)
-      Dim cdoAnonymous, cdoBasic, cdoSendUsingPort As Integer
       Dim mail As New MailMessage
       mail.From = emailFrom
       mail.To = emailTo
       mail.Subject = "Error in " & ApplicationName
       mail.Body = Message
       mail.BodyFormat = MailFormat.Html
-
-
-      cdoAnonymous = 0
-      cdoBasic = 1
-      cdoSendUsingPort = 2
 
       If SmtpLogin <> "" Then
         ' Use SMTP authentication
@@ -419,7 +408,7 @@ Public Class DataErrorReport
     AddNameValueCollectionToAddDescription("Request Headers", _httpContext.Request.Headers)
     AddNameValueCollectionToAddDescription("Cookie Headers", _httpContext.Request.Cookies)
     AddNameValueCollectionToAddDescription("Server variables", _httpContext.Request.ServerVariables)
-    AddNameValueCollectionToAddDescription("App Cache", CType(_httpContext.Cache, IEnumerable))
+    AddNameValueCollectionToAddDescription("App Cache", _httpContext.Cache)
     AddNameValueCollectionToAddDescription("Applications objects", _httpContext.Application)
     AddNameValueCollectionToAddDescription("Session objects", If(_httpContext.Session Is Nothing, Nothing, From key As String In _httpContext.Session Select New DictionaryEntry(key, _httpContext.Session(key))))
   End Sub
@@ -443,7 +432,6 @@ Public Class DataErrorReport
 
   Public Function AddNameValueCollectionToAddDescription(ByVal GroupName As String, ByVal oColl As NameValueCollection) As String
     AddTextToAddDescription(GroupName)
-    Dim sToolTip As String = ""
     '// Get Collection keys
     Dim sKey As String
     Try
@@ -459,7 +447,6 @@ Public Class DataErrorReport
 
   Public Function AddNameValueCollectionToAddDescription(ByVal GroupName As String, ByVal oColl As IEnumerable) As String
     AddTextToAddDescription(GroupName)
-    Dim sToolTip As String = ""
     '// Get Collection keys
     Dim sKey As DictionaryEntry
 
@@ -475,7 +462,6 @@ Public Class DataErrorReport
 
   Public Function AddNameValueCollectionToAddDescription(ByVal GroupName As String, ByVal oColl As HttpApplicationState) As String
     AddTextToAddDescription(GroupName)
-    Dim sToolTip As String = ""
     '// Get Collection keys
     Dim sKey As String
     Try
@@ -490,7 +476,6 @@ Public Class DataErrorReport
 
   Public Function AddNameValueCollectionToAddDescription(ByVal GroupName As String, ByVal oColl As HttpCookieCollection) As String
     AddTextToAddDescription(GroupName)
-    Dim sToolTip As String = ""
     Try
       '// Get Collection keys
       Dim sKey As String
